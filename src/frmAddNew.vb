@@ -42,9 +42,9 @@ Partial Public Class frmAddNew
 
         Dim ListView1 As ListView
 
-        ' The Owner must be a frmMain. The menu and every LookUp function depend on it, and the
+        ' The Owner must be a frmDataLogger. The menu and every LookUp function depend on it, and the
         ' cast fails for any other owner.
-        ListView1 = CType(Owner, frmMain).ListView1
+        ListView1 = CType(Owner, frmDataLogger).ListView1
 
         Me.ContextMenu1.MenuItems.Clear()
 
@@ -288,7 +288,7 @@ Partial Public Class frmAddNew
 
     Private Function LookUpDataKey(ByVal sDisplayText As String) As String
 
-        For Each lvi As ListViewItem In CType(Owner, frmMain).ListView1.Items
+        For Each lvi As ListViewItem In CType(Owner, frmDataLogger).ListView1.Items
             If lvi.SubItems(0).Text = sDisplayText Then
                 Return CStr(lvi.Tag)
             End If
@@ -298,7 +298,7 @@ Partial Public Class frmAddNew
 
     Private Function LookUpMin(ByVal sDisplayText As String) As Double
 
-        For Each lvi As ListViewItem In CType(Owner, frmMain).ListView1.Items
+        For Each lvi As ListViewItem In CType(Owner, frmDataLogger).ListView1.Items
             If lvi.SubItems(0).Text = sDisplayText Then
                 Return CDbl(lvi.SubItems(5).Text)
             End If
@@ -308,7 +308,7 @@ Partial Public Class frmAddNew
 
     Private Function LookUpMax(ByVal sDisplayText As String) As Double
 
-        For Each lvi As ListViewItem In CType(Owner, frmMain).ListView1.Items
+        For Each lvi As ListViewItem In CType(Owner, frmDataLogger).ListView1.Items
             If lvi.SubItems(0).Text = sDisplayText Then
                 Return CDbl(lvi.SubItems(6).Text)
             End If

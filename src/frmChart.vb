@@ -137,9 +137,9 @@ Public Class frmChart
     Private Function LookUpDataKey(ByVal sDisplayText As String) As String
         Dim cp As ListViewItem
 
-        ' Owner must be a frmMain. Column 0 holds the display text and the row's Tag holds the
+        ' Owner must be a frmDataLogger. Column 0 holds the display text and the row's Tag holds the
         ' data key.
-        For Each cp In CType(Me.Owner, frmMain).ListView1.Items
+        For Each cp In CType(Me.Owner, frmDataLogger).ListView1.Items
             If cp.SubItems(0).Text = sDisplayText Then Return CStr(cp.Tag)
         Next
 
@@ -148,7 +148,7 @@ Public Class frmChart
     Private Function LookUpMin(ByVal sDisplayText As String) As Double
         Dim cp As ListViewItem
 
-        For Each cp In CType(Me.Owner, frmMain).ListView1.Items
+        For Each cp In CType(Me.Owner, frmDataLogger).ListView1.Items
             ' Column 5 is parsed with the current culture. The function returns 0 when no row
             ' matches.
             If cp.SubItems(0).Text = sDisplayText Then Return CDbl(cp.SubItems(5).Text)
@@ -160,7 +160,7 @@ Public Class frmChart
 
         Dim cp As ListViewItem
 
-        For Each cp In CType(Me.Owner, frmMain).ListView1.Items
+        For Each cp In CType(Me.Owner, frmDataLogger).ListView1.Items
             ' Column 6 is parsed with the current culture. The function returns 0 when no row
             ' matches.
             If cp.SubItems(0).Text = sDisplayText Then Return CDbl(cp.SubItems(6).Text)

@@ -240,7 +240,7 @@ Partial Public Class frmDataLogger
         ' Running past the last playback row throws, and that exception is what ends replay and
         ' leaves this method.
         If drPB Is Nothing Then
-          Throw New System.ArgumentOutOfRangeException("PlayBack File complete.")
+          Throw New System.ArgumentOutOfRangeException(Nothing, "PlayBack File complete.")
         End If
 
         ' The midnight literal equals an unset Date, so this captures the first row's time only
@@ -269,7 +269,7 @@ Partial Public Class frmDataLogger
           If m_bPlayBackData Then
             'get values from values log
             If drPB Is Nothing Then
-              Throw New System.ArgumentOutOfRangeException("PlayBack File complete.")
+              Throw New System.ArgumentOutOfRangeException(Nothing, "PlayBack File complete.")
             Else
               Try
                 If Not IsDBNull(drPB.Item(lstItem.Tag)) Then
@@ -286,7 +286,7 @@ Partial Public Class frmDataLogger
               If wdAEM.Checked = True Then
                 Try
                   EnsureWideBandComPortOpen(9600)
-                  sAFR = ".9" & vbLf & "14.7" & vbLf & "8"
+                  sAFR = System.Text.Encoding.ASCII.GetString(m_bytWideBandInput)
                   If sAFR.IndexOf(Chr(10)) > 0 Then
                     sStartPosEx = sAFR.LastIndexOf(Chr(10), sAFR.LastIndexOf(Chr(10)) - 1)
                     sEndPosEx = sAFR.LastIndexOf(Chr(10))

@@ -33,7 +33,7 @@ Partial Public Class frmDataLogger
 	Friend WithEvents txtLog As System.Windows.Forms.TextBox
 	Friend WithEvents lbHex As System.Windows.Forms.ListBox
 	Private WithEvents WideBandRS232 As Rs232
-	Private WithEvents Evaluator1 As Evaluator
+	Private WithEvents Evaluator1 As New Evaluator
 	Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
 	Friend WithEvents txtBaudrate As System.Windows.Forms.TextBox
 	Friend WithEvents Label4 As System.Windows.Forms.Label
@@ -109,13 +109,6 @@ Partial Public Class frmDataLogger
 	Private HotKeyStartStop As System.Windows.Forms.Keys
 	Private HotKeyStartStopModifiers As Integer
 
-	''' <summary>
-	''' Elapsed seconds are (later count - earlier count) / frequency. For example, a frequency of
-	''' 10,000,000 and a difference of 2,500,000 gives 0.25 s. The frequency must be nonzero before
-	''' it is used as a divisor.
-	''' </summary>
-	Private Declare Auto Function QueryPerformanceCounter Lib "kernel32.dll" (ByRef lpPerformanceCount As Long) As Boolean
-	Private Declare Auto Function QueryPerformanceFrequency Lib "kernel32.dll" (ByRef lpFrequency As Long) As Boolean
 	''' <summary>
 	''' Returns nonzero on success and 0 if the key combination cannot be registered. Each
 	''' registered id must later be released with UnregisterHotKey using the same window handle.

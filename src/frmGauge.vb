@@ -42,12 +42,12 @@ Public Class frmGauge
         Me.Width = width
     End Sub
 
-    Sub New(ByVal GaugeTemplateFile As String, ByVal Top As Integer, ByVal Left As Integer, ByVal Height As Integer, ByVal width As Integer, ByVal RefreshRate As Double, ByVal arrDataRequestItems As ArrayList, ByRef frmOwner As frmMain)
+    Sub New(ByVal GaugeTemplateFile As String, ByVal Top As Integer, ByVal Left As Integer, ByVal Height As Integer, ByVal width As Integer, ByVal RefreshRate As Double, ByVal arrDataRequestItems As ArrayList, ByRef frmOwner As frmDataLogger)
         MyBase.New()
 
         ' The owner is set here because Load, the menu builder and the lookup functions all cast
-        ' Owner to frmMain and read its ListView1. Forms built with the other constructors need
-        ' Owner set to a frmMain before they are shown.
+        ' Owner to frmDataLogger and read its ListView1. Forms built with the other constructors need
+        ' Owner set to a frmDataLogger before they are shown.
         Me.Owner = frmOwner
         'This call is required by the Windows Form Designer.
         InitializeComponent()
@@ -100,7 +100,7 @@ Public Class frmGauge
     Public Sub LoadDataItemsListView()
         'Builds the context menu with the available data items for each gauge pointer
 
-        Dim lvwDataItems As ListView = CType(Me.Owner, frmMain).ListView1
+        Dim lvwDataItems As ListView = CType(Me.Owner, frmDataLogger).ListView1
         ' Clearing also removes the designer's Resize and Close items, so they are re-added at the
         ' end of the menu.
         Me.ContextMenu1.MenuItems.Clear()
@@ -277,7 +277,7 @@ Public Class frmGauge
 
     Private Function LookUpDataKey(ByVal sDisplayText As String) As String
         Dim oListViewItem As ListViewItem
-        For Each oListViewItem In CType(Me.Owner, frmMain).ListView1.Items
+        For Each oListViewItem In CType(Me.Owner, frmDataLogger).ListView1.Items
             If oListViewItem.SubItems(0).Text = sDisplayText Then
                 Return oListViewItem.Tag
             End If
@@ -285,7 +285,7 @@ Public Class frmGauge
     End Function
     Private Function LookUpMin(ByVal sDisplayText As String) As Double
         Dim oListViewItem As ListViewItem
-        For Each oListViewItem In CType(Me.Owner, frmMain).ListView1.Items
+        For Each oListViewItem In CType(Me.Owner, frmDataLogger).ListView1.Items
             If oListViewItem.SubItems(0).Text = sDisplayText Then
                 ' Column 5 holds the minimum and column 6 the maximum. CDbl parses with the
                 ' current culture and throws on non-numeric text.
@@ -295,7 +295,7 @@ Public Class frmGauge
     End Function
     Private Function LookUpMax(ByVal sDisplayText As String) As Double
         Dim oListViewItem As ListViewItem
-        For Each oListViewItem In CType(Me.Owner, frmMain).ListView1.Items
+        For Each oListViewItem In CType(Me.Owner, frmDataLogger).ListView1.Items
             If oListViewItem.SubItems(0).Text = sDisplayText Then
                 Return CDbl(oListViewItem.SubItems(6).Text)
             End If
