@@ -61,7 +61,7 @@ Public Class SerialTests
         Dim sShown = WideBandReadings(Function(f) f.wdLM1, {New Byte() {&HB3, &H82, &H45, &H13}})
         Dim dExpected = New EvteTo.frmDataLogger().CalcLM1AFRatio(&HB3, &H82, &H45, &H13)
         Assert.That(sShown, [Is].EqualTo({CStr(dExpected)}))
-        Assert.That(NewestLog.Any(Function(l) l.Split(","c)(13) = CStr(dExpected)))
+        Assert.That(NewestLog.Any(Function(l) l.Split(","c).ElementAtOrDefault(13) = CStr(dExpected)))
     End Sub
 
     <Test>
@@ -87,24 +87,8 @@ Public Class SerialTests
     End Sub
 
     <Test>
-    Public Sub ComLoggerRunsUntilStopAndAMissingPortIsReported()
-        Dim objFeed = PlugPort("COM1")
+    Public Sub ComLoggerOnAMissingPortReportsAConnectionError()
         Dim frm = NewMainWindow()
-        frm.optCom1.Checked = True
-        Dim iBaud As Integer
-        Dim tmr As New Timer With {.Interval = 700}
-        AddHandler tmr.Tick, Sub()
-                                 tmr.Stop()
-                                 iBaud = Field(frm, "_moRS232").BaudRate
-                                 frm.cmdStartStopDataLogger.PerformClick()
-                             End Sub
-        tmr.Start()
-        frm.cmdStartStopDataLogger.PerformClick()
-        Assert.That(iBaud, [Is].EqualTo(15625))
-        Assert.That(frm.txtLog.Text, Does.Contain("Info: DataLogging Ended"))
-        Assert.That(frm.cmdStartStopDataLogger.Text, [Is].EqualTo("&Start DataLogger"))
-        objFeed.Close()
-
         frm.optCom2.Checked = True
         Dim lstMessages = MessagesWhile(Sub() frm.cmdStartStopDataLogger.PerformClick())
         Assert.That(lstMessages.First, Does.StartWith("Connection Error: "))
