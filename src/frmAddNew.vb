@@ -116,10 +116,10 @@ Partial Public Class frmAddNew
 
         mnuItem = CType(sender, MenuItem)
 
-        ' This clears every sibling, including the clicked item, so each pointer submenu keeps at
-        ' most one checked data item.
+        ' This clears every other sibling, so each pointer submenu keeps at most one checked data
+        ' item.
         For Each mnu As MenuItem In mnuItem.Parent.MenuItems
-            mnu.Checked = False
+            If mnu IsNot mnuItem Then mnu.Checked = False
         Next
 
         If mnuItem.Checked Then
@@ -264,6 +264,7 @@ Partial Public Class frmAddNew
         ' one pointer has a data item.
         If sDataItem = False Then
             MessageBox.Show("Please select at least one data item for your gauge." & vbCrLf & "Use the right mouse button to select a data item for each gauge pointer listed.", "Add New Gauge Widget", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            fWidget.Dispose()
             Exit Sub
         End If
 
@@ -365,12 +366,15 @@ TrySaveTemplate:
             GaugeContainer1.Serializer.Save(Application.StartupPath & "\GaugeTemplates\" & System.IO.Path.GetFileNameWithoutExtension(sfDataPath.FileName) & ".xml")
             LoadTemplateCombo(System.IO.Path.GetFileNameWithoutExtension(sfDataPath.FileName))
             LoadDataItemsListView()
+            sfDataPath.Dispose()
         Else
+            sfDataPath.Dispose()
             ' Answering No shows the save dialog again. Answering Yes saves nothing, but the
-            ' preview keeps the wizard's changes.
+            ' preview keeps the wizard's changes, and the data item menu is rebuilt for them.
             If MessageBox.Show("Are you sure you wish to cancel this template?", "Cancel template", MessageBoxButtons.YesNo) = DialogResult.No Then
                 GoTo TrySaveTemplate
             End If
+            LoadDataItemsListView()
         End If
 
     End Sub

@@ -36,6 +36,7 @@ Public Class frmGauge
         'Add any initialization after the InitializeComponent() call
         _GaugeTemplateFileName = GaugeTemplateFile
         GaugeRefreshRate = RefreshRate
+        Me.StartPosition = FormStartPosition.Manual
         Me.Top = Top
         Me.Left = Left
         Me.Height = Height
@@ -196,9 +197,9 @@ Public Class frmGauge
         Dim mnu As MenuItem = CType(sender, MenuItem)
         Dim mnuItem As MenuItem
         Dim mnuDataItem As MenuItem
-        ' Unchecking every sibling first keeps at most one data item checked per pointer.
+        ' Unchecking every other sibling first keeps at most one data item checked per pointer.
         For Each mnuItem In mnu.Parent.MenuItems
-            mnuItem.Checked = False
+            If mnuItem IsNot mnu Then mnuItem.Checked = False
         Next
         If mnu.Checked Then
             mnu.Checked = False

@@ -53,7 +53,7 @@ Module Helpers
         Return obj.GetType.GetField(sName, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(obj)
     End Function
 
-    ''' <summary>Closes every message box shown while actDo runs and returns "caption: text" of each.</summary>
+    ''' <summary>Closes every message box and other dialog shown while actDo runs and returns "caption: text" of each message box.</summary>
     Function MessagesWhile(ByVal actDo As Action) As List(Of String)
         Dim lstMessages As New List(Of String)
         Dim tmr As New Timer With {.Interval = 50}
@@ -61,6 +61,8 @@ Module Helpers
                                  For Each frmOpen As Form In Application.OpenForms.Cast(Of Form).ToList
                                      If frmOpen.GetType.Name = "MessageBoxForm" Then
                                          lstMessages.Add(frmOpen.Text & ": " & Field(frmOpen, "msgbox_text"))
+                                         frmOpen.Close()
+                                     ElseIf frmOpen.Modal Then
                                          frmOpen.Close()
                                      End If
                                  Next

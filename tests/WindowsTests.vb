@@ -10,15 +10,21 @@ Public Class WindowsTests
     End Sub
 
     ''' <summary>Add New Gauge Widget with the given data item on the template's pointer.</summary>
-    Private Function AddGauge(ByVal frm As EvteTo.frmDataLogger, ByVal sDataItem As String, Optional ByVal sRefresh As String = "0.0") As List(Of String)
+    Private Function AddGauge(ByVal frm As EvteTo.frmDataLogger, ByVal sDataItem As String, Optional ByVal sRefresh As String = "0.0", Optional ByVal iClicks As Integer = 1) As List(Of String)
         frm.cmdAddGauge.PerformClick()
         Dim frmAdd = frm.OwnedForms.OfType(Of EvteTo.frmAddNew).Last
         Assert.That(frmAdd.cboTemplates.Text, [Is].EqualTo("BlueData"))
-        If sDataItem <> "" Then frmAdd.ContextMenu1.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = "Gauge: Default / Pointer: Default").MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = sDataItem).PerformClick()
+        For iClick As Integer = 1 To If(sDataItem = "", 0, iClicks)
+            DataItemMenu(frmAdd.ContextMenu1, "Gauge: Default / Pointer: Default", sDataItem).PerformClick()
+        Next
         frmAdd.txtRefreshRate.Text = sRefresh
         Dim lstMessages = MessagesWhile(Sub() frmAdd.cmdAdd.PerformClick())
         frmAdd.Close()
         Return lstMessages
+    End Function
+
+    Private Function DataItemMenu(ByVal mnuContext As ContextMenu, ByVal sPointer As String, ByVal sDataItem As String) As MenuItem
+        Return mnuContext.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = sPointer).MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = sDataItem)
     End Function
 
     <Test>
@@ -30,6 +36,9 @@ Public Class WindowsTests
         Assert.That({objDial.Scales(0).Minimum, objDial.Scales(0).Maximum}, [Is].EqualTo({0, 8000}))
         LogSession(frm, 12)
         Assert.That(objDial.Pointers("Default").Value, [Is].EqualTo(CDbl(Reading(frm, "Engine RPM"))))
+        ' Choosing the pointer's data item again clears it.
+        DataItemMenu(frmGauge.ContextMenu1, "Gauge: Default / Pointer: Default", "Engine RPM").PerformClick()
+        Assert.That(frmGauge.DataRequestItems, [Is].Empty)
         frmGauge.mnuCloseGauge.PerformClick()
         Assert.That(EvteTo.lstGauges, [Is].Empty)
         frm.Close()
@@ -39,8 +48,26 @@ Public Class WindowsTests
     Public Sub AddGaugeRefusesNoDataItemAndABadRefreshRate()
         Dim frm = NewMainWindow()
         Assert.That(AddGauge(frm, ""), Has.One.Contains("Please select at least one data item"))
+        Assert.That(AddGauge(frm, "Engine RPM", "0.0", 2), Has.One.Contains("Please select at least one data item"))
         Assert.That(AddGauge(frm, "Coolant Temp", "fast"), Has.One.Contains("Refresh Rate must be a number"))
         Assert.That(EvteTo.lstGauges, [Is].Empty)
+        frm.Close()
+    End Sub
+
+    <Test>
+    Public Sub NewTemplateLeftUnsavedOffersItsPointersDataItems()
+        Dim frm = NewMainWindow()
+        frm.cmdAddGauge.PerformClick()
+        Dim frmAdd = frm.OwnedForms.OfType(Of EvteTo.frmAddNew).Last
+        frmAdd.GetType.GetMethod("cmdCreateNewTemplate_LinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frmAdd, {Nothing, Nothing})
+        Dim frmWizard = Application.OpenForms.OfType(Of Dundas.Gauges.Wizard.DundasGaugeWizardForm).Last
+        frmWizard.Controls.OfType(Of Button).First(Function(b) b.Text = "Add &Linear Gauge").PerformClick()
+        Dim lstMessages = MessagesWhile(Sub() frmWizard.Controls.OfType(Of Button).First(Function(b) b.Text = "&Finish").PerformClick())
+        Assert.That(lstMessages, Has.One.Contains("Are you sure you wish to cancel this template?"))
+
+        DataItemMenu(frmAdd.ContextMenu1, "Gauge: Linear1 / Pointer: Default", "Coolant Temp").PerformClick()
+        Assert.That(frmAdd.GaugeContainer1.LinearGauges("Linear1").Scales(0).Maximum, [Is].EqualTo(140))
+        frmAdd.Close()
         frm.Close()
     End Sub
 
