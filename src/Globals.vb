@@ -132,7 +132,7 @@ Module Globals
     Public lstAlerts As New ArrayList
 
     Private Declare Auto Function SendMessage Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByRef lParam As LVBKIMAGE) As Boolean
-    Public Declare Auto Function SendMessage Lib "user32.dll" Alias "SendMessage" (ByVal hWnd As IntPtr, ByVal wMsg As Int32, ByVal wParam As Int32, ByVal lParam As Object) As Long
+    Public Declare Auto Function SendMessage Lib "user32.dll" Alias "SendMessage" (ByVal hWnd As IntPtr, ByVal wMsg As Int32, ByVal wParam As Int32, ByVal lParam As Int32) As Long
     Function SetListViewBackgroundImage(ByVal ListView As ListView _
 , ByVal BackgroundImageFileName As String) As Boolean
         ' Routine for ListView control to Display Background Image.

@@ -286,7 +286,7 @@ Partial Public Class frmDataLogger
               If wdAEM.Checked = True Then
                 Try
                   EnsureWideBandComPortOpen(9600)
-                  sAFR = System.Text.Encoding.ASCII.GetString(m_bytWideBandInput)
+                  sAFR = System.Text.Encoding.ASCII.GetString(If(m_bytWideBandInput, New Byte() {}))
                   If sAFR.IndexOf(Chr(10)) > 0 Then
                     sStartPosEx = sAFR.LastIndexOf(Chr(10), sAFR.LastIndexOf(Chr(10)) - 1)
                     sEndPosEx = sAFR.LastIndexOf(Chr(10))
@@ -329,19 +329,21 @@ Partial Public Class frmDataLogger
                 Try
                   EnsureWideBandComPortOpen(9600)
 
-                  For i As Integer = UBound(m_bytWideBandInput) To 0 Step -1
+                  If Not (m_bytWideBandInput Is Nothing) Then
+                    For i As Integer = UBound(m_bytWideBandInput) To 0 Step -1
 
-                    ' A 00 01 02 run marks a frame, and the byte after it is the value in tenths.
-                    ' So 147 reads as 14.7, and the largest possible value is 25.5.
-                    If m_bytWideBandInput(i) = &H0 And i + 3 <= UBound(m_bytWideBandInput) Then
-                      If m_bytWideBandInput(i + 1) = &H1 And m_bytWideBandInput(i + 2) = &H2 Then
-                        ' Converting message to components
-                        dRetVal = Convert.ToDouble(m_bytWideBandInput(i + 3)) / 10
-                        m_bytWideBandInput = Nothing
-                        Exit For
+                      ' A 00 01 02 run marks a frame, and the byte after it is the value in tenths.
+                      ' So 147 reads as 14.7, and the largest possible value is 25.5.
+                      If m_bytWideBandInput(i) = &H0 And i + 3 <= UBound(m_bytWideBandInput) Then
+                        If m_bytWideBandInput(i + 1) = &H1 And m_bytWideBandInput(i + 2) = &H2 Then
+                          ' Converting message to components
+                          dRetVal = Convert.ToDouble(m_bytWideBandInput(i + 3)) / 10
+                          m_bytWideBandInput = Nothing
+                          Exit For
+                        End If
                       End If
-                    End If
-                  Next
+                    Next
+                  End If
 
                 Catch ex
                   WriteLogMain("", ",ZTX Error: " & ex.Message)
@@ -351,7 +353,11 @@ Partial Public Class frmDataLogger
             Else
               SendHex(lstItem.SubItems.Item(1).Text)
               WaitForResponse()
-              dRetVal = Eval(lstItem.SubItems.Item(2).Text)
+              Try
+                dRetVal = Eval(lstItem.SubItems.Item(2).Text)
+              Catch ex
+                dRetVal = -999
+              End Try
             End If
           End If
 
@@ -644,7 +650,7 @@ Partial Public Class frmDataLogger
     Try
       topKey = Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
       ' CreateSubKey makes sure the key exists before it is reopened for writing.
-      topKey.CreateSubKey("EvteTo")
+      topKey.CreateSubKey("EvteTo").Close()
       topKey.Close()
 
       topKey = Registry.LocalMachine.OpenSubKey("Software\EvteTo", True)
@@ -662,12 +668,13 @@ Partial Public Class frmDataLogger
 
     Try
       topKey = Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
-      topKey.CreateSubKey("EvteTo")
+      topKey.CreateSubKey("EvteTo").Close()
       topKey.Close()
 
       topKey = Registry.LocalMachine.OpenSubKey("Software\EvteTo", True)
       Return CType(topKey.GetValue(Item, DefaultValue), String)
     Catch ex As Exception
+      Return DefaultValue
     Finally
       If Not topKey Is Nothing Then
         topKey.Close()

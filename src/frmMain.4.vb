@@ -169,6 +169,7 @@ Partial Public Class frmMain
         ' Each close has its own Try so that a failure on one, such as a log file never opened,
         ' does not skip the others.
         Try : objLogFile.Close() : Catch ex As Exception : End Try
+        objLogFile = Nothing
 
         Try : If moRS232 IsNot Nothing Then : If moRS232.IsOpen = True Then : moRS232.Close() : End If : End If : Catch ex As Exception : End Try
 
@@ -207,9 +208,12 @@ Partial Public Class frmMain
             ' With no session running, a short "EFI" session is opened, one two-byte reply is read
             ' and the session is closed again.
             StartFTDILogger("EFI")
-            SendHex(sHexString)
-            WaitForResponse()
-            EndFTDIDataLogging("")
+            Try
+                SendHex(sHexString)
+                WaitForResponse()
+            Finally
+                EndFTDIDataLogging("")
+            End Try
 
         End If
 
@@ -561,7 +565,8 @@ Partial Public Class frmMain
 
                 FT_RxQ_Bytes = 0 'reset bytes received count
 
-                ' The loop below ends only on enough bytes, a cancel, or m_bInitTimeout.
+                ' The loop below ends only on enough bytes, a cancel, or m_bInitTimeout, which is
+                ' set once the timeout clock runs out.
                 IsTimeout()
                 Do
 
@@ -577,6 +582,7 @@ Partial Public Class frmMain
                         WriteLog("Response Enough Bytes found - " & FT_RxQ_Bytes, LogType.Debug)
                         Exit Do 'there should be enough control chars now
                     End If
+                    If IsTimeout(1) Then m_bInitTimeout = True
 
                 Loop Until FT_RxQ_Bytes >= BytesToRead Or m_bCancelled = True Or m_bInitTimeout = True
 

@@ -5,7 +5,9 @@ Public Class LoggingTests
     Public Sub FtdiSessionShowsAndWritesEachFormulasReadings()
         PlugEcu(EcuLines)
         Dim frm = NewMainWindow()
-        TickOnly(frm, "Engine RPM", "Coolant Temp", "Throttle Position", "Engine Load")
+        TickOnly(frm, "Engine RPM", "Coolant Temp", "Throttle Position", "Timing Advance", "Engine Load")
+        ' A formula the evaluator cannot work out gives no reading, and logging goes on.
+        frm.ListView1.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "Timing Advance").SubItems(2).Text = "x-("
         LogSession(frm, 20)
         Assert.That(frm.txtLog.Text, Does.Contain("Info: Connection successful...").And.Contain("Info: Datalogger Ended."))
         Assert.That(frm.cmdStartStopDataLogger.Text, [Is].EqualTo("&Start DataLogger"))

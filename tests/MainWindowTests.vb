@@ -52,6 +52,15 @@ Public Class MainWindowTests
                            End Sub)
         Assert.That(frm.txtLogNote.Text, [Is].Empty)
         Assert.That(NewestLog.Any(Function(l) l.Split(","c).Length = 4 AndAlso l.EndsWith(",turbo spooled")))
+
+        ' The next session writes no file, so its note goes nowhere, without an error.
+        frm.cmdLogToFile.PerformClick()
+        LogSession(frm, 8, Sub()
+                               frm.txtLogNote.Text = "no file"
+                               frm.cmdLogNoteToFile.PerformClick()
+                           End Sub)
+        Assert.That(frm.txtLog.Text, Does.Not.Contain("Error:"))
+        frm.cmdLogToFile.PerformClick()
         frm.Close()
     End Sub
 
