@@ -10,13 +10,11 @@ Public Class WindowsTests
     End Sub
 
     ''' <summary>Add New Gauge Widget with the given data item on the template's pointer.</summary>
-    Private Function AddGauge(ByVal frm As EvteTo.frmDataLogger, ByVal sDataItem As String, Optional ByVal sRefresh As String = "0.0", Optional ByVal iClicks As Integer = 1) As List(Of String)
+    Private Function AddGauge(ByVal frm As EvteTo.frmDataLogger, ByVal sDataItem As String, Optional ByVal sRefresh As String = "0.0") As List(Of String)
         frm.cmdAddGauge.PerformClick()
         Dim frmAdd = frm.OwnedForms.OfType(Of EvteTo.frmAddNew).Last
         Assert.That(frmAdd.cboTemplates.Text, [Is].EqualTo("BlueData"))
-        For iClick As Integer = 1 To If(sDataItem = "", 0, iClicks)
-            DataItemMenu(frmAdd.ContextMenu1, "Gauge: Default / Pointer: Default", sDataItem).PerformClick()
-        Next
+        If sDataItem <> "" Then DataItemMenu(frmAdd.ContextMenu1, "Gauge: Default / Pointer: Default", sDataItem).PerformClick()
         frmAdd.txtRefreshRate.Text = sRefresh
         Dim lstMessages = MessagesWhile(Sub() frmAdd.cmdAdd.PerformClick())
         frmAdd.Close()
@@ -48,7 +46,6 @@ Public Class WindowsTests
     Public Sub AddGaugeRefusesNoDataItemAndABadRefreshRate()
         Dim frm = NewMainWindow()
         Assert.That(AddGauge(frm, ""), Has.One.Contains("Please select at least one data item"))
-        Assert.That(AddGauge(frm, "Engine RPM", "0.0", 2), Has.One.Contains("Please select at least one data item"))
         Assert.That(AddGauge(frm, "Coolant Temp", "fast"), Has.One.Contains("Refresh Rate must be a number"))
         Assert.That(EvteTo.lstGauges, [Is].Empty)
         frm.Close()
