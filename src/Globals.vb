@@ -354,7 +354,7 @@ End Module
                     MyBase.WndProc(m)
             End Select
         End Sub
-        Private Sub HandleCustomDraw(ByRef nmlvcd As NMLVCUSTOMDRAW, ByVal ByRefm As System.Windows.Forms.Message)
+        Private Sub HandleCustomDraw(ByRef nmlvcd As NMLVCUSTOMDRAW, ByVal m As System.Windows.Forms.Message)
             Select Case nmlvcd.nmcd.dwDrawStage
                 Case CDDS_PREPAINT, CDDS_ITEMPREPAINT
                     ' Set the background color to an invalid color to make the background transparent,

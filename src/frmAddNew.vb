@@ -186,7 +186,7 @@ Partial Public Class frmAddNew
         End If
 
 
-        Dim sDataItem As Boolean = False
+        Dim bDataItemSelected As Boolean = False
         ' The widget takes the preview container's current size, so resizing this dialog sizes the
         ' widget. Height comes before Width in the argument list.
         Dim fWidget As New frmGauge(Application.StartupPath & "\GaugeTemplates\" & cboTemplates.Text & ".xml", 0, 0, Me.GaugeContainer1.Height, Me.GaugeContainer1.Width, CDbl(txtRefreshRate.Text))
@@ -223,7 +223,7 @@ Partial Public Class frmAddNew
 
                         fWidget.DataRequestItems.Add(gd)
 
-                        sDataItem = True
+                        bDataItemSelected = True
                         Exit For
                     End If
                 Next
@@ -253,7 +253,7 @@ Partial Public Class frmAddNew
 
                         fWidget.DataRequestItems.Add(gd)
 
-                        sDataItem = True
+                        bDataItemSelected = True
                         Exit For
                     End If
                 Next
@@ -262,7 +262,7 @@ Partial Public Class frmAddNew
 
         ' The widget is already built at this point. It is only registered and shown when at least
         ' one pointer has a data item.
-        If sDataItem = False Then
+        If bDataItemSelected = False Then
             MessageBox.Show("Please select at least one data item for your gauge." & vbCrLf & "Use the right mouse button to select a data item for each gauge pointer listed.", "Add New Gauge Widget", MessageBoxButtons.OK, MessageBoxIcon.Error)
             fWidget.Dispose()
             Exit Sub

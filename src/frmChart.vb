@@ -135,35 +135,35 @@ Public Class frmChart
     End Sub
 
     Private Function LookUpDataKey(ByVal sDisplayText As String) As String
-        Dim cp As ListViewItem
+        Dim lvi As ListViewItem
 
         ' Owner must be a frmDataLogger. Column 0 holds the display text and the row's Tag holds the
         ' data key.
-        For Each cp In CType(Me.Owner, frmDataLogger).ListView1.Items
-            If cp.SubItems(0).Text = sDisplayText Then Return CStr(cp.Tag)
+        For Each lvi In CType(Me.Owner, frmDataLogger).ListView1.Items
+            If lvi.SubItems(0).Text = sDisplayText Then Return CStr(lvi.Tag)
         Next
 
     End Function
 
     Private Function LookUpMin(ByVal sDisplayText As String) As Double
-        Dim cp As ListViewItem
+        Dim lvi As ListViewItem
 
-        For Each cp In CType(Me.Owner, frmDataLogger).ListView1.Items
+        For Each lvi In CType(Me.Owner, frmDataLogger).ListView1.Items
             ' Column 5 is parsed with the current culture. The function returns 0 when no row
             ' matches.
-            If cp.SubItems(0).Text = sDisplayText Then Return CDbl(cp.SubItems(5).Text)
+            If lvi.SubItems(0).Text = sDisplayText Then Return CDbl(lvi.SubItems(5).Text)
         Next
 
     End Function
 
     Private Function LookUpMax(ByVal sDisplayText As String) As Double
 
-        Dim cp As ListViewItem
+        Dim lvi As ListViewItem
 
-        For Each cp In CType(Me.Owner, frmDataLogger).ListView1.Items
+        For Each lvi In CType(Me.Owner, frmDataLogger).ListView1.Items
             ' Column 6 is parsed with the current culture. The function returns 0 when no row
             ' matches.
-            If cp.SubItems(0).Text = sDisplayText Then Return CDbl(cp.SubItems(6).Text)
+            If lvi.SubItems(0).Text = sDisplayText Then Return CDbl(lvi.SubItems(6).Text)
         Next
 
     End Function
@@ -297,7 +297,7 @@ Public Class frmChart
 
 #End Region
 
-    Private Sub GaugeContainer1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Chart1.MouseDown
+    Private Sub Chart1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Chart1.MouseDown
         If e.Button = MouseButtons.Right Then
             blnMoving = True
             MouseDownX = e.X
@@ -305,13 +305,13 @@ Public Class frmChart
         End If
     End Sub
 
-    Private Sub GaugeContainer1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Chart1.MouseUp
+    Private Sub Chart1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Chart1.MouseUp
         If e.Button = MouseButtons.Right Then
             blnMoving = False
         End If
     End Sub
 
-    Private Sub GaugeContainer1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Chart1.MouseMove
+    Private Sub Chart1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Chart1.MouseMove
         If blnMoving = True Then
             Dim pLocal As System.Drawing.Point = New Point
             ' MouseDownX and MouseDownY are never updated. The chart moves with the form, so the
@@ -327,9 +327,9 @@ Public Class frmChart
         ' Clearing removes the designer's menu items, so the menu is rebuilt each time.
         Me.ContextMenu1.MenuItems.Clear()
 
-        Dim c1 As MenuItem = Me.ContextMenu1.MenuItems.Add("Set Data Items...")
+        Dim m As MenuItem = Me.ContextMenu1.MenuItems.Add("Set Data Items...")
         ' A "-" caption makes a separator. The data items follow it.
-        c1 = Me.ContextMenu1.MenuItems.Add("-")
+        m = Me.ContextMenu1.MenuItems.Add("-")
 
         AddDataItems()
 
@@ -338,19 +338,19 @@ Public Class frmChart
     Private Sub AddDataItems()
         'load default
         Dim sDefaultPath As String = Application.StartupPath & "\DataSettings\Data.xml"
-        Dim xparent As Object
-        xparent = New System.Xml.XmlDocument
+        Dim xmlDoc As Object
+        xmlDoc = New System.Xml.XmlDocument
         ' With no resolver, Load does not fetch external resources named in the file.
-        xparent.XmlResolver = Nothing
+        xmlDoc.XmlResolver = Nothing
         ' Data.xml is not checked for first, so a missing file makes Load throw and the form fails
         ' to load.
-        xparent.Load(sDefaultPath)
+        xmlDoc.Load(sDefaultPath)
 
-        Dim clistModes1 As System.Xml.XmlNodeList
-        clistModes1 = xparent.SelectNodes("/EvteToDataLogger/vehicle/ecu/Mode2/DataListItem")
+        Dim nodes As System.Xml.XmlNodeList
+        nodes = xmlDoc.SelectNodes("/EvteToDataLogger/vehicle/ecu/Mode2/DataListItem")
 
         Dim cNode As System.Xml.XmlNode
-        For Each cNode In clistModes1
+        For Each cNode In nodes
             ' The second parent is the ecu node. A missing "name" or "Display" attribute throws
             ' here.
             If cNode.ParentNode.ParentNode.Attributes.GetNamedItem("name").Value = "EFI" Then

@@ -205,8 +205,8 @@ Partial Public Class frmDataLogger
     Dim drPB As DataRow
     Dim drLog As DataRow
 
-    Dim sStartPosEx As Integer
-    Dim sEndPosEx As Integer
+    Dim iStartPos As Integer
+    Dim iEndPos As Integer
 
     Dim ex As Exception
 
@@ -288,9 +288,9 @@ Partial Public Class frmDataLogger
                   EnsureWideBandComPortOpen(9600)
                   sAFR = System.Text.Encoding.ASCII.GetString(If(m_bytWideBandInput, New Byte() {}))
                   If sAFR.IndexOf(Chr(10)) > 0 Then
-                    sStartPosEx = sAFR.LastIndexOf(Chr(10), sAFR.LastIndexOf(Chr(10)) - 1)
-                    sEndPosEx = sAFR.LastIndexOf(Chr(10))
-                    dRetVal = Double.Parse(sAFR.Substring(sStartPosEx, sEndPosEx - sStartPosEx))
+                    iStartPos = sAFR.LastIndexOf(Chr(10), sAFR.LastIndexOf(Chr(10)) - 1)
+                    iEndPos = sAFR.LastIndexOf(Chr(10))
+                    dRetVal = Double.Parse(sAFR.Substring(iStartPos, iEndPos - iStartPos))
                     m_bytWideBandInput = Nothing
                   Else
                     dRetVal = -999
@@ -462,12 +462,12 @@ Partial Public Class frmDataLogger
   ''' + 500) * 128 / 10000 = 8.0384.
   ''' </summary>
   Public Function CalcLM1AFRatio(ByVal byt1 As Byte, ByVal byt2 As Byte, ByVal byt3 As Byte, ByVal byt4 As Byte) As Double
-    Dim intLambdaVoltage As Double
-    Dim intTemp As Double
+    Dim dAFMultiplier As Double
+    Dim dLambda As Double
 
-    intLambdaVoltage = (byt1 And &H1) * 128 + (byt2 And &H7F)
-    intTemp = (byt3 And &H3F) * 128 + (byt4 And &H7F)
-    CalcLM1AFRatio = Convert.ToDouble((intTemp + 500) * intLambdaVoltage) / Convert.ToDouble(10000)
+    dAFMultiplier = (byt1 And &H1) * 128 + (byt2 And &H7F)
+    dLambda = (byt3 And &H3F) * 128 + (byt4 And &H7F)
+    CalcLM1AFRatio = Convert.ToDouble((dLambda + 500) * dAFMultiplier) / Convert.ToDouble(10000)
   End Function
 
   Public Sub EndFTDIDataLogging(Optional ByVal sLogText As String = "")

@@ -424,7 +424,7 @@ Partial Public Class frmMain
         End If
     End Function
 
-    Private Sub Form1_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
 
         Try
             If Not moRS232 Is Nothing Then

@@ -115,31 +115,31 @@ Namespace FTD2XX
         End Function
 
         ''' <summary>FT_ListDevices with FT_LIST_NUMBER_ONLY: the number of connected devices.</summary>
-        Public Function FT_GetNumberOfDevices(ByRef arg1 As Integer, ByRef arg2 As String, ByVal dwFlags As Integer) As Integer
+        Public Function FT_GetNumberOfDevices(ByRef lngNumDevices As Integer, ByRef lpszBuffer As String, ByVal dwFlags As Integer) As Integer
             If Not EcuPresent() Then
-                arg1 = 0
+                lngNumDevices = 0
                 Return FT_DEVICE_NOT_FOUND
             End If
-            arg1 = 1
+            lngNumDevices = 1
             Return FT_OK
         End Function
 
         ''' <summary>FT_ListDevices by index: the serial number or description, ended by a NUL.</summary>
-        Public Function FT_GetDeviceString(ByVal arg1 As Integer, ByRef arg2 As String, ByVal dwFlags As Integer) As Integer
-            If Not EcuPresent() OrElse arg1 <> 0 Then Return FT_DEVICE_NOT_FOUND
+        Public Function FT_GetDeviceString(ByVal lngIndex As Integer, ByRef lpszBuffer As String, ByVal dwFlags As Integer) As Integer
+            If Not EcuPresent() OrElse lngIndex <> 0 Then Return FT_DEVICE_NOT_FOUND
             Select Case dwFlags
                 Case FT_LIST_BY_SERIAL_NUMBER
-                    arg2 = SIM_SERIAL & Chr(0)
+                    lpszBuffer = SIM_SERIAL & Chr(0)
                 Case FT_LIST_BY_DESCRIPTION
-                    arg2 = SIM_DESCRIPTION & Chr(0)
+                    lpszBuffer = SIM_DESCRIPTION & Chr(0)
                 Case Else
                     Return FT_INVALID_PARAMETER
             End Select
             Return FT_OK
         End Function
 
-        Public Function FT_OpenByDescription(ByVal arg1 As String, ByVal arg2 As Integer, ByRef lngHandle As Integer) As Integer
-            If Not EcuPresent() OrElse arg2 <> FT_OPEN_BY_DESCRIPTION OrElse arg1 <> SIM_DESCRIPTION Then Return FT_DEVICE_NOT_FOUND
+        Public Function FT_OpenByDescription(ByVal lpszDescription As String, ByVal dwFlags As Integer, ByRef lngHandle As Integer) As Integer
+            If Not EcuPresent() OrElse dwFlags <> FT_OPEN_BY_DESCRIPTION OrElse lpszDescription <> SIM_DESCRIPTION Then Return FT_DEVICE_NOT_FOUND
             m_bOpen = True
             m_qRx.Clear()
             lngHandle = SIM_HANDLE
