@@ -168,8 +168,7 @@ Module Globals
 
     ' Writes the text as UTF-8 into a new stream
     Public Function StringToStream(ByVal s As String) As System.IO.Stream
-        Dim bytes(s.Length - 1) As Byte
-        bytes = Encoding.UTF8.GetBytes(s)
+        Dim bytes As Byte() = Encoding.UTF8.GetBytes(s)
         Dim st As System.IO.Stream = New System.IO.MemoryStream(s.Length)
         st.Write(bytes, 0, bytes.Length)
         st.Position = 0

@@ -337,7 +337,7 @@ Partial Public Class frmDataLogger
                       If m_bytWideBandInput(i) = &H0 And i + 3 <= UBound(m_bytWideBandInput) Then
                         If m_bytWideBandInput(i + 1) = &H1 And m_bytWideBandInput(i + 2) = &H2 Then
                           ' Converting message to components
-                          dRetVal = Convert.ToDouble(m_bytWideBandInput(i + 3)) / 10
+                          dRetVal = m_bytWideBandInput(i + 3) / 10
                           m_bytWideBandInput = Nothing
                           Exit For
                         End If
@@ -467,7 +467,7 @@ Partial Public Class frmDataLogger
 
     dAFMultiplier = (byt1 And &H1) * 128 + (byt2 And &H7F)
     dLambda = (byt3 And &H3F) * 128 + (byt4 And &H7F)
-    CalcLM1AFRatio = Convert.ToDouble((dLambda + 500) * dAFMultiplier) / Convert.ToDouble(10000)
+    CalcLM1AFRatio = (dLambda + 500) * dAFMultiplier / 10000
   End Function
 
   Public Sub EndFTDIDataLogging(Optional ByVal sLogText As String = "")
