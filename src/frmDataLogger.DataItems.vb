@@ -513,18 +513,6 @@ Partial Public Class frmDataLogger
     End Select
   End Sub
 
-#Region " Interface Objects "
-
-#End Region
-
-#Region " Datalogger "
-
-#End Region
-
-#Region " Manual Send "
-
-#End Region
-
   Private Sub TimerSpeed_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimerSpeed.Tick
     ' The first tick only records a baseline. m_lDataCount counts each checked item read, not each
     ' row, so the rate is readings per tick.
@@ -681,9 +669,5 @@ Partial Public Class frmDataLogger
       End If
     End Try
   End Function
-
-#Region "WideBand"
-
-#End Region
 
 End Class

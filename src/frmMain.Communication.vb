@@ -276,9 +276,6 @@ Partial Public Class frmMain
 
     End Sub
 
-#Region "File Log Functions"
-
-#End Region
 #End Region
 
     Private Sub StartRS232Logger()
