@@ -93,6 +93,21 @@ Public Class SerialTests
         Dim lstMessages = MessagesWhile(Sub() frm.cmdStartStopDataLogger.PerformClick())
         Assert.That(lstMessages.First, Does.StartWith("Connection Error: "))
         Assert.That(frm.cmdStartStopDataLogger.Text, [Is].EqualTo("&Start DataLogger"))
+
+        ' Neither an earlier FTDI start nor a port left open by an earlier session stands in for the checked port.
+        PlugEcu(Nothing)
+        frm.optFTDI.Checked = True
+        frm.cmdStartStopDataLogger.PerformClick()
+        PlugPort("COM1")
+        frm.optCom1.Checked = True
+        Dim tmrStop As New Timer With {.Interval = 300}
+        AddHandler tmrStop.Tick, Sub() If frm.cmdStartStopDataLogger.Text = "&Stop Datalogger" Then frm.cmdStartStopDataLogger.PerformClick()
+        tmrStop.Start()
+        frm.cmdStartStopDataLogger.PerformClick()
+        Assert.That(frm.txtLog.Text, Does.Contain("DataLogging Ended"))
+        frm.optCom2.Checked = True
+        Assert.That(MessagesWhile(Sub() frm.cmdStartStopDataLogger.PerformClick()), Has.Some.StartsWith("Connection Error: "))
+        tmrStop.Stop()
         frm.Close()
     End Sub
 
