@@ -28,23 +28,27 @@ Public Class SerialTests
         m_prcSocat = Nothing
     End Sub
 
-    ''' <summary>Logs the wideband item alone while feed sends each byte run in turn, waiting for each to show.</summary>
-    Private Function WideBandReadings(ByVal mnuSensor As Func(Of EvteTo.frmDataLogger, MenuItem), ByVal bytRuns As Byte()()) As List(Of String)
-        Dim objFeed = PlugPort("COM3")
-        Dim frm = NewMainWindow()
+    ''' <summary>Logs the wideband item alone from ComPort iPort while feed sends each byte run in turn, waiting up to five seconds for each to show.</summary>
+    Private Function WideBandReadings(ByVal frm As EvteTo.frmDataLogger, ByVal mnuSensor As Func(Of EvteTo.frmDataLogger, MenuItem), ByVal bytRuns As Byte()(), Optional ByVal iPort As Integer = 3) As List(Of String)
+        Dim objFeed = PlugPort("COM" & iPort)
         TickOnly(frm, "WideBand AFR")
         mnuSensor(frm).PerformClick()
-        frm.wdCom3.PerformClick()
+        frm.mnuWdComPort.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = "ComPort " & iPort).PerformClick()
         Dim lstShown As New List(Of String)
+        Dim sLast = Reading(frm, "WideBand AFR")
+        Dim dteGiveUp = Now.AddSeconds(5)
         Dim iRun As Integer = 0
         Dim tmr As New Timer With {.Interval = 50}
         AddHandler tmr.Tick, Sub()
                                  Dim sShown = Reading(frm, "WideBand AFR")
-                                 If iRun > 0 AndAlso (lstShown.Count = 0 OrElse lstShown.Last <> sShown) AndAlso sShown <> "" Then lstShown.Add(sShown)
+                                 If iRun > 0 AndAlso sShown <> sLast AndAlso sShown <> "" Then
+                                     lstShown.Add(sShown)
+                                     sLast = sShown
+                                 End If
                                  If iRun = lstShown.Count AndAlso iRun < bytRuns.Length Then
                                      objFeed.Write(bytRuns(iRun), 0, bytRuns(iRun).Length)
                                      iRun += 1
-                                 ElseIf lstShown.Count = bytRuns.Length Then
+                                 ElseIf lstShown.Count = bytRuns.Length OrElse Now > dteGiveUp Then
                                      tmr.Stop()
                                      frm.cmdStartStopDataLogger.PerformClick()
                                  End If
@@ -52,28 +56,37 @@ Public Class SerialTests
         tmr.Start()
         frm.cmdStartStopDataLogger.PerformClick()
         objFeed.Close()
-        frm.Close()
+        Unplug()
         Return lstShown
     End Function
 
     <Test>
     Public Sub Lm1FramesShowAsTheirAirFuelRatio()
-        Dim sShown = WideBandReadings(Function(f) f.wdLM1, {New Byte() {&HB3, &H82, &H45, &H13}})
-        Dim dExpected = New EvteTo.frmDataLogger().CalcLM1AFRatio(&HB3, &H82, &H45, &H13)
+        Dim frm = NewMainWindow()
+        Dim sShown = WideBandReadings(frm, Function(f) f.wdLM1, {New Byte() {&HB3, &H82, &H45, &H13}})
+        Dim dExpected = frm.CalcLM1AFRatio(&HB3, &H82, &H45, &H13)
         Assert.That(sShown, [Is].EqualTo({CStr(dExpected)}))
         Assert.That(NewestLog.Any(Function(l) l.Split(","c).ElementAtOrDefault(13) = CStr(dExpected)))
+        ' The next session reads ComPort 4 once it is chosen, not the port the last one left open.
+        sShown = WideBandReadings(frm, Function(f) f.wdLM1, {New Byte() {&HB3, &H82, &H45, &H0}}, 4)
+        Assert.That(sShown, [Is].EqualTo({CStr(frm.CalcLM1AFRatio(&HB3, &H82, &H45, &H0))}))
+        frm.Close()
     End Sub
 
     <Test>
     Public Sub AemLinesShowEachValueSent()
-        Dim sShown = WideBandReadings(Function(f) f.wdAEM, {Text.Encoding.ASCII.GetBytes(vbCrLf & "14.7" & vbCrLf), Text.Encoding.ASCII.GetBytes("12.9" & vbCrLf & "13.1" & vbCrLf)})
+        Dim frm = NewMainWindow()
+        Dim sShown = WideBandReadings(frm, Function(f) f.wdAEM, {Text.Encoding.ASCII.GetBytes(vbCrLf & "14.7" & vbCrLf), Text.Encoding.ASCII.GetBytes("12.9" & vbCrLf & "13.1" & vbCrLf)})
         Assert.That(sShown, [Is].EqualTo({"14.7", "13.1"}))
+        frm.Close()
     End Sub
 
     <Test>
     Public Sub ZeitronixFramesShowTheirValueInTenths()
-        Dim sShown = WideBandReadings(Function(f) f.wdZTX, {New Byte() {9, 0, 1, 2, 147}})
+        Dim frm = NewMainWindow()
+        Dim sShown = WideBandReadings(frm, Function(f) f.wdZTX, {New Byte() {9, 0, 1, 2, 147}})
         Assert.That(sShown, [Is].EqualTo({"14.7"}))
+        frm.Close()
     End Sub
 
     <Test>
