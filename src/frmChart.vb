@@ -124,7 +124,7 @@ Public Class frmChart
 
         Dim cdi As Globals.ChartDataItem
         For Each cdi In DataRequestItems
-            If IsDBNull(dr(cdi.DataKey)) = False Then
+            If dr.Table.Columns.Contains(cdi.DataKey) AndAlso IsDBNull(dr(cdi.DataKey)) = False Then
                 ' The X value is the elapsed time turned into clock text. For example, 90 seconds
                 ' after the start the difference is about 0.00104 days, which formats as
                 ' "00:01:30.000". The "HH" part wraps back to 00 after 24 hours of logging.

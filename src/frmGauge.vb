@@ -311,7 +311,7 @@ Public Class frmGauge
     Public Sub UpdateValues(ByRef dr As DataRow)
         Dim GaugeDataItem As Globals.GaugeDataItem
         For Each GaugeDataItem In DataRequestItems
-            If Not IsNothing(dr.Item(GaugeDataItem.DataKey)) Then
+            If dr.Table.Columns.Contains(GaugeDataItem.DataKey) AndAlso Not IsNothing(dr.Item(GaugeDataItem.DataKey)) Then
                 If Not IsDBNull(dr.Item(GaugeDataItem.DataKey)) Then
                     Select Case GaugeDataItem.GaugeType
                         Case Globals.gType.CircularGauge

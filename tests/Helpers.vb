@@ -3,7 +3,7 @@ Imports System.Reflection
 ''' <summary>Starts the program's windows as the program does and drives them as a user would.</summary>
 Module Helpers
 
-    Public ReadOnly EcuLines As String() = {"INIT 00 00 00 00", "FE 01", "FF 02", "FD 03", "17 33", "21 20 40", "07 5A", "06 28", "1C 50", "3B 05", "3C 02", "CLEAR CA 3B 3C", "CA 00"}
+    Public ReadOnly EcuLines As String() = {"INIT 00 00 00 00", "FE 01", "FF 02", "FD 03", "17 33", "21 20 40", "07 5A", "06 28", "1C 50", "3B 05", "3C 02", "82 32", "CLEAR CA 3B 3C", "CA 00"}
 
     ''' <summary>The main window, shown so that its Load runs.</summary>
     Function NewMainWindow() As EvteTo.frmDataLogger

@@ -25,6 +25,14 @@ Public Class WindowsTests
         Return mnuContext.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = sPointer).MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = sDataItem)
     End Function
 
+    ''' <summary>Logs AYC Lateral G, whose rows have no column for an EFI item; logging must go on.</summary>
+    Private Sub LogAycSession(ByVal frm As EvteTo.frmDataLogger)
+        frm.cboECU.SelectedIndex = 1
+        TickOnly(frm, "AYC Lateral G")
+        LogSession(frm, 3)
+        Assert.That(frm.txtLog.Text, Does.Not.Contain("Error:"))
+    End Sub
+
     <Test>
     Public Sub GaugeTakesTheItemsScaleAndFollowsTheLog()
         Dim frm = NewMainWindow()
@@ -34,6 +42,10 @@ Public Class WindowsTests
         Assert.That({objDial.Scales(0).Minimum, objDial.Scales(0).Maximum}, [Is].EqualTo({0, 8000}))
         LogSession(frm, 12)
         Assert.That(objDial.Pointers("Default").Value, [Is].EqualTo(CDbl(Reading(frm, "Engine RPM"))))
+        ' Another ECU's rows have no Engine RPM, so the pointer keeps its value.
+        Dim dRpm = objDial.Pointers("Default").Value
+        LogAycSession(frm)
+        Assert.That(objDial.Pointers("Default").Value, [Is].EqualTo(dRpm))
         ' Choosing the pointer's data item again clears it.
         DataItemMenu(frmGauge.ContextMenu1, "Gauge: Default / Pointer: Default", "Engine RPM").PerformClick()
         Assert.That(frmGauge.DataRequestItems, [Is].Empty)
@@ -116,6 +128,10 @@ Public Class WindowsTests
         Assert.That(frmChart.Chart1.Series.Select(Function(s) s.Name), [Is].EqualTo({"Coolant Temp"}))
         frm.mnuShowHideGraphs.PerformClick()
         Assert.That(frmChart.Visible, [Is].False)
+        ' Another ECU's rows have no Coolant Temp, so its series, hidden or not, gets no points.
+        Dim iPoints = frmChart.Chart1.Series("Coolant Temp").Points.Count
+        LogAycSession(frm)
+        Assert.That(frmChart.Chart1.Series("Coolant Temp").Points.Count, [Is].EqualTo(iPoints))
         frm.Close()
     End Sub
 
